@@ -1,0 +1,467 @@
+''' <summary>
+''' Wraps registry calls on the key at hKey\RegistryPath, so set both before calling. Most methods
+''' swallow errors and return False, an empty result or the caller's default.
+''' </summary>
+Class RegTools
+
+
+    Private mRegistryPath As String
+    Private mhKey As Integer
+    Private mCreate As Integer
+    Private mlResult As Integer
+
+
+    ' Return last error code
+    Public Property Result() As Integer
+        Get
+            Result = mlResult
+        End Get
+        Set(ByVal Value As Integer)
+            mlResult = Value
+        End Set
+    End Property
+    ' Parent Key
+    Public Property hKey() As Hkeys
+        Get
+            hKey = mhKey
+        End Get
+        Set(ByVal Value As Hkeys)
+            mhKey = Value
+        End Set
+    End Property
+
+    Public Property RegistryPath() As String
+        Get
+            Return mRegistryPath
+        End Get
+        Set(ByVal Value As String)
+            mRegistryPath = Value
+        End Set
+    End Property
+
+
+    Function CreateKey(ByRef NewKey As String) As Boolean
+        Dim hSubKey As Integer
+        Dim SA As SECURITY_ATTRIBUTES
+        On Error GoTo CreateKeyErr
+        ' The new subkey's handle is closed at once; only whether the create call succeeded is
+        ' returned.
+        CreateKey = (RegCreateKeyEx(Me.hKey, mRegistryPath & "\" _
+        & NewKey & "\", 0, "", REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate) = ERROR_SUCCESS)
+        RegCloseKey(hSubKey)
+
+CreateKeyExit:
+        Exit Function
+
+CreateKeyErr:
+        Resume CreateKeyExit
+
+    End Function
+
+    Function DeleteKey(ByRef Key As String) As Boolean
+        Dim hSubKey As Integer
+
+        Dim SA As SECURITY_ATTRIBUTES
+        On Error GoTo DeleteKeyErr
+
+        ' The parent path is created if absent, then Key beneath it is deleted.
+        RegCreateKeyEx(mhKey, mRegistryPath, 0, "",
+               REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate)
+
+        If RegDeleteKey(hSubKey, Key) = ERROR_SUCCESS Then
+            DeleteKey = True
+        Else
+            RegCloseKey(hSubKey)
+            DeleteKey = False
+        End If
+
+DeleteKeyExit:
+        Exit Function
+
+DeleteKeyErr:
+        LastError = Err.Description
+        Dim strerr As string = "RegTools-DeleteKey: " & LastError
+        ErrHnd(strerr)
+        Resume DeleteKeyExit
+
+    End Function
+
+    ' Returns all Keys
+
+    Sub GetAllKeys(ByRef KeysList() As String)
+
+        Dim i As Integer
+        Dim RetVal As Integer
+        Dim cClass As String
+        Dim dClass As Integer
+        Dim hSubKey As Integer
+        Dim cBuffer As String
+        Dim dBuffer As Integer
+        Dim lReserved As Integer
+        Dim SA As SECURITY_ATTRIBUTES
+        Dim http_keys As FILETIME
+
+        On Error GoTo GetKeysError
+        i = 0
+        lReserved = 0
+
+        ' Index 0 stays empty; entries start at 1, each made of the two buffers joined by a space.
+        ReDim KeysList(0)
+
+        RetVal = RegCreateKeyEx(mhKey, mRegistryPath, 0, "", REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate)
+        Do While RetVal = ERROR_SUCCESS
+
+            cClass = Space$(255)
+            dClass = Len(cClass)
+
+            ' Both lengths are reset before every call because the call replaces them with the
+            ' count written.
+            cBuffer = Space$(255)
+            dBuffer = Len(cBuffer)
+            RetVal = RegEnumKeyEx(hSubKey, i, cClass, dClass, lReserved, cBuffer, dBuffer, http_keys)
+
+
+            If RetVal = 0 Then
+                ReDim Preserve KeysList(UBound(KeysList) + 1)
+                KeysList(UBound(KeysList)) = Left$(cClass, dClass) & " " & Left$(cBuffer, dBuffer)
+                Debug.Print(KeysList(UBound(KeysList)))
+            End If
+
+            ' Enumeration ends at the first nonzero return, which covers both running out of
+            ' subkeys and any failure.
+            i = i + 1
+        Loop
+        RegCloseKey(hSubKey)
+GetKeysExit:
+        Exit Sub
+
+GetKeysError:
+        LastError = Err.Description
+        Dim strErr As string = "RegTools-GetAllKeys " & LastError
+        ErrHnd(strErr)
+        Resume GetKeysExit
+
+    End Sub
+
+    'Retrieves a key
+    Function GetAKey(ByRef Subkey As String) As String
+
+        Dim i As Integer
+        Dim RetVal As Integer
+        Dim cClass As String
+        Dim dClass As Integer
+        Dim cBuffer As String
+        Dim dBuffer As Integer
+        Dim hSubKey As Integer
+        Dim http_keys As FILETIME
+
+        On Error GoTo GetKeysError
+
+        i = 0
+        GetAKey = ""
+
+        RetVal = RegOpenKeyEx(mhKey, mRegistryPath, 0, &H3F, hSubKey)
+        Do While RetVal = ERROR_SUCCESS
+
+            cClass = New String(Chr(0), 2000)
+            dClass = Len(cClass)
+            cBuffer = New String(Chr(0), 2000)
+            dBuffer = Len(cBuffer)
+            RetVal = RegEnumKeyEx(hSubKey, i, cClass, dClass, 0, cBuffer, dBuffer, http_keys)
+
+            If RetVal = 0 Then
+
+                GetAKey = Left$(cClass, dClass) & " " & Left$(cBuffer, dBuffer)
+
+                ' GetValueData reads DisplayName from RegistryPath itself, not from the subkey
+                ' just enumerated. On a match the index advances by two. The function returns the
+                ' last entry enumerated.
+                If StrComp(GetValueData("DisplayName", ""), Subkey, CompareMethod.Text) = 0 Then
+
+                    i = i + 1
+                End If
+                i = i + 1
+            End If
+        Loop
+
+        RegCloseKey(hSubKey)
+
+GetKeysExit:
+        Exit Function
+
+GetKeysError:
+        LastError = Err.Description
+        Dim strErr As string = "RegTools-GetAllKeys: " & LastError
+        ErrHnd(strErr)
+        Resume GetKeysExit
+
+    End Function
+
+    'Returns all SubKeys
+    Function GetAllSubKeys(ByRef SubKeysList(,) As String) As Boolean
+
+        Dim i As Integer
+        Dim RetVal As Integer
+        Dim cKeyClass As String
+        Dim dKeyClass As Integer
+        Dim dValue As Integer
+        Dim cValue As String
+        Dim hSubKey As Integer
+        Dim dReserved As Integer
+        Dim lType As Integer
+
+        On Error GoTo GetSubKeysError
+
+        i = 0
+        dReserved = 0
+
+        ' Row 1 holds value names and row 2 their data; row 0 and column 0 stay empty. ReDim
+        ' Preserve can only grow the last dimension, so each value is stored as a column.
+        ReDim SubKeysList(2, 0)
+        GetAllSubKeys = False
+
+        RetVal = RegOpenKeyEx(mhKey, mRegistryPath, 0, KEY_QUERY_VALUE, hSubKey)
+        Do While RetVal = ERROR_SUCCESS
+            ' Returns True once the key opens, even when it holds no values.
+            GetAllSubKeys = True
+            cKeyClass = New String(Chr(0), 1024)
+            dKeyClass = Len(cKeyClass)
+            cValue = New String(Chr(0), 1024)
+            dValue = Len(cValue)
+            RetVal = RegEnumValue(hSubKey, i, cKeyClass, dKeyClass, dReserved, lType, cValue, dValue)
+            If RetVal = 0 Then
+                ReDim Preserve SubKeysList(2, UBound(SubKeysList, 2) + 1)
+                SubKeysList(1, UBound(SubKeysList, 2)) = Left$(cKeyClass, dKeyClass)
+                ' The reported length counts the terminating NUL, so "abc" reports 4 and keeps 3
+                ' characters.
+                SubKeysList(2, UBound(SubKeysList, 2)) = Left$(cValue, dValue - 1)
+            End If
+            i = i + 1
+        Loop
+
+        RegCloseKey(hSubKey)
+
+GetSubKeysExit:
+        Exit Function
+
+GetSubKeysError:
+        LastError = Err.Description
+        Dim strErr As string = "RegTools-GetAllSubKeys: " & LastError
+        ErrHnd(strErr)
+        Resume GetSubKeysExit
+
+    End Function
+
+    Function DeleteSubKey(ByRef Subkey As String) As Boolean
+
+        Dim hSubKey As Integer
+        Dim SA As SECURITY_ATTRIBUTES
+
+        On Error GoTo DeleteSubKeyErr
+
+        RegCreateKeyEx(mhKey, mRegistryPath, 0, "", _
+               REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate)
+
+        ' Deletes the value named Subkey, not a key; the path is created if absent.
+        If RegDeleteValue(hSubKey, Subkey) = ERROR_SUCCESS Then
+            DeleteSubKey = True
+        Else
+            DeleteSubKey = False
+        End If
+
+        RegCloseKey(hSubKey)
+
+DeleteSubKeyExit:
+        Exit Function
+
+DeleteSubKeyErr:
+        Resume DeleteSubKeyExit
+
+    End Function
+
+    Function CreateSubKey(ByRef Subkey As String, _
+    ByRef DefaultValue As Object) As Boolean
+
+        Dim RetVal As Integer
+        Dim hSubKey As Integer
+        Dim SA As SECURITY_ATTRIBUTES
+
+        On Error GoTo LocalError
+
+        RegCreateKeyEx(mhKey, mRegistryPath, 0, "", _
+        REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate)
+
+        ' Stored as a string value; the path is created if absent.
+        RetVal = RegSetValueEx(hSubKey, Subkey, 0, REG_SZ, CStr(DefaultValue), Len(DefaultValue))
+
+        RegCloseKey(hSubKey)
+        CreateSubKey = (RetVal = ERROR_SUCCESS)
+
+LocalExit:
+        Exit Function
+
+LocalError:
+        Resume LocalExit
+
+    End Function
+
+    Function GetValueData(ByRef Subkey As String, _
+    ByRef szDefault As Object) As Object
+
+        Dim szData As String
+        Dim nSize As Integer
+        Dim RetVal As Integer
+        Dim hSubKey As Integer
+
+        On Error GoTo LocalError
+
+        szData = New String(Chr(0), 500)
+        nSize = Len(szData)
+
+        RegOpenKeyEx(mhKey, mRegistryPath, 0, &H3F, hSubKey)
+
+
+        RetVal = RegQueryValueEx(hSubKey, Subkey, 0, _
+        0, szData, nSize)
+
+        ' Trim removes only spaces, so unused NUL padding still counts toward Len.
+        szData = Trim(szData)
+
+        mlResult = RetVal
+
+
+        RegCloseKey(hSubKey)
+
+        ' On failure or empty data the caller's default is returned, and Result keeps the API
+        ' return code.
+        If RetVal = ERROR_SUCCESS And Len(szData) > 0 Then
+            ' The reported size includes the terminating NUL, so "EN" reports 3 and returns "EN".
+            GetValueData = Left$(szData, nSize - 1)
+        Else
+            GetValueData = szDefault
+        End If
+
+LocalExit:
+        Exit Function
+
+LocalError:
+        Resume LocalExit
+
+    End Function
+
+    Function SetValueData(ByRef Subkey As String, _
+    ByRef NewValue As Object) As Boolean
+
+        Dim RetVal As Integer
+        Dim hSubKey As Integer
+        Dim SA As SECURITY_ATTRIBUTES
+
+        On Error GoTo LocalError
+
+        RegCreateKeyEx(mhKey, mRegistryPath, 0, "", _
+               REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate)
+
+        RetVal = RegSetValueEx(hSubKey, Subkey, 0, REG_SZ, CStr(NewValue), Len(NewValue))
+        RegCloseKey(hSubKey)
+        SetValueData = (RetVal = ERROR_SUCCESS)
+
+LocalExit:
+        Exit Function
+
+LocalError:
+        Resume LocalExit
+
+    End Function
+
+    ' Sets a binary registry value
+
+    Function SetBinValueData(ByRef Subkey As String, _
+    ByRef NewValue As Short) As Boolean
+
+
+        Dim RetVal As Integer
+        Dim hSubKey As Integer
+        Dim SA As SECURITY_ATTRIBUTES
+        Dim cTmp As Object
+
+
+        On Error GoTo LocalError
+
+        RegCreateKeyEx(mhKey, mRegistryPath, 0, "", _
+                        REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate)
+
+        ' LongToStr packs the Short into four characters, and the value is written with type 4 and
+        ' length 4 to match.
+        cTmp = LongToStr(CInt(NewValue))
+
+        RetVal = RegSetValueEx(hSubKey, Subkey, 0, 4, CStr(cTmp), 4)
+        RegCloseKey(hSubKey)
+        SetBinValueData = (RetVal = ERROR_SUCCESS)
+
+LocalExit:
+        Exit Function
+
+LocalError:
+        Resume LocalExit
+
+    End Function
+
+    ' Retrieves a binary registry value
+    Function GetBinValueData(ByRef Subkey As String, _
+    ByRef szDefault As Object) As Object
+
+        Dim szData As String
+        Dim nSize As Integer
+        Dim RetVal As Integer
+        Dim hSubKey As Integer
+
+        On Error GoTo LocalError
+
+        szData = Space(255)
+        nSize = Len(szData)
+
+        ' Opened for query only, unlike the other methods.
+        RegOpenKeyEx(mhKey, mRegistryPath, 0, KEY_QUERY_VALUE, hSubKey)
+
+
+        RetVal = RegQueryValueEx(hSubKey, Subkey, 0, _
+        0, szData, nSize)
+
+        mlResult = RetVal
+        RegCloseKey(hSubKey)
+
+        If RetVal = ERROR_SUCCESS And Len(szData) > 1 Then
+            GetBinValueData = StrToLong(szData)
+
+        Else
+            GetBinValueData = szDefault
+        End If
+
+LocalExit:
+        Exit Function
+
+LocalError:
+        Resume LocalExit
+
+    End Function
+    Private Function StrToLong(ByRef cLongStr As String) As Integer
+
+        Dim i As Short
+        Dim cPower As Short
+
+
+        StrToLong = 0
+        cPower = 0
+
+        For i = 0 To 24 Step 8
+            ' Reads the first four characters least significant first, the inverse of LongToStr:
+            ' Chr(4) & Chr(3) & Chr(2) & Chr(1) gives &H01020304. cLongStr is ByRef and loses
+            ' those characters.
+            StrToLong = StrToLong + Asc(cLongStr) * (2 ^ cPower)
+            cLongStr = Microsoft.VisualBasic.Right(cLongStr, Len(cLongStr) - 1)
+            cPower = cPower + 8 'advance 1 byte
+        Next i
+
+    End Function
+
+End Class
