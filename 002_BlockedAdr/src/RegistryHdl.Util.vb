@@ -79,8 +79,6 @@ Err_:
             mRegTool.RegistryPath = PATH & RegistryKey
             bRegOk = mRegTool.SetValueData(RegistrySubKey, RegistryValue)
             VxdSaveSetting = bRegOk
-            ' Returns True whenever no exception is raised, whatever SetValueData returned.
-            VxdSaveSetting = True
         Catch ex As Exception
             ErrStr = MODULE_ & "VxdSaveSetting " & ERR.Description
             ErrHnd(ErrStr)

@@ -151,10 +151,10 @@ HdlErr:
             strLine = ""
 
             Do
-                ' Reads one byte per call, always into index 0. LF is dropped; CR is kept in the
-                ' line and ends it, so returned lines end with Chr(13).
+                ' Reads one byte per call, always into index 0. CR ends the line; both CR and LF
+                ' are dropped.
                 IOCount = mystreamReader.Read(mystreamBuff, pos, 1)
-                If mystreamBuff(0) <> 10 Then
+                If mystreamBuff(0) <> 10 And mystreamBuff(0) <> 13 Then
                     strLine = strLine & Chr(mystreamBuff(0))
                 End If
             Loop Until mystreamBuff(0) = 13 Or IOCount < 1

@@ -25,7 +25,7 @@ Public Class frmBlockedAdr
 
             ' End stops the whole process at once, so the popup never shows without the main
             ' application running.
-            If IseNativRunning() = False Then
+            If IseWellavioRunning() = False Then
                 End
             End If
 

@@ -154,6 +154,8 @@ GetKeysError:
         Dim dBuffer As Integer
         Dim hSubKey As Integer
         Dim http_keys As FILETIME
+        Dim sPath As String
+        Dim sName As String
 
         On Error GoTo GetKeysError
 
@@ -171,14 +173,15 @@ GetKeysError:
 
             If RetVal = 0 Then
 
-                GetAKey = Left$(cClass, dClass) & " " & Left$(cBuffer, dBuffer)
+                ' Reads DisplayName from the subkey just enumerated and stops at the first match.
+                sPath = mRegistryPath
+                mRegistryPath = sPath & "\" & Left$(cClass, dClass)
+                sName = GetValueData("DisplayName", "")
+                mRegistryPath = sPath
+                If StrComp(sName, Subkey, CompareMethod.Text) = 0 Then
 
-                ' GetValueData reads DisplayName from RegistryPath itself, not from the subkey
-                ' just enumerated. On a match the index advances by two. The function returns the
-                ' last entry enumerated.
-                If StrComp(GetValueData("DisplayName", ""), Subkey, CompareMethod.Text) = 0 Then
-
-                    i = i + 1
+                    GetAKey = Left$(cClass, dClass) & " " & Left$(cBuffer, dBuffer)
+                    Exit Do
                 End If
                 i = i + 1
             End If
