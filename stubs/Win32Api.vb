@@ -31,8 +31,8 @@ Module Win32Api
         Return LastHandle
     End Function
 
-    ' A string comes back followed by its NUL, with a size that counts the NUL; a DWORD as its four
-    ' bytes as characters, least significant first, with size 4.
+    ' A string comes back as stored, with its NUL only if the size it was written with counted it;
+    ' a DWORD as its four bytes as characters, least significant first, with size 4.
     Private Function ValueData(ByVal Key As Microsoft.Win32.RegistryKey, ByVal Name As String, ByRef lpType As Integer, ByRef lpData As String, ByRef lpcbData As Integer) As Integer
         Dim Value As Object = Key.GetValue(Name)
 
@@ -42,7 +42,7 @@ Module Win32Api
             lpData = LongToStr(CInt(Value))
         Else
             lpType = REG_SZ
-            lpData = CStr(Value) & Chr(0)
+            lpData = CStr(Value)
         End If
         lpcbData = Len(lpData)
         Return ERROR_SUCCESS
@@ -83,7 +83,7 @@ Module Win32Api
     End Function
 
     ' Type 4 takes the four characters that LongToStr makes and stores the DWORD; any other type
-    ' stores the first cbData characters as a string.
+    ' stores the first cbData characters of the string and the NUL that ends it, as Windows does.
     Public Function RegSetValueEx(ByVal hKey As Integer, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, ByVal lpData As String, ByVal cbData As Integer) As Integer
         Dim Key As Microsoft.Win32.RegistryKey = KeyOf(hKey)
         Dim i As Integer
@@ -96,7 +96,7 @@ Module Win32Api
             Next
             Key.SetValue(lpValueName, nValue, Microsoft.Win32.RegistryValueKind.DWord)
         Else
-            Key.SetValue(lpValueName, Left(lpData, cbData))
+            Key.SetValue(lpValueName, Left(lpData & Chr(0), cbData))
         End If
         Return ERROR_SUCCESS
     End Function

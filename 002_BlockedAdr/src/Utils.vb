@@ -152,9 +152,9 @@ HdlErr:
 
             Do
                 ' Reads one byte per call, always into index 0. CR ends the line; both CR and LF
-                ' are dropped.
+                ' are dropped, and so is the old byte left in the buffer at end of file.
                 IOCount = mystreamReader.Read(mystreamBuff, pos, 1)
-                If mystreamBuff(0) <> 10 And mystreamBuff(0) <> 13 Then
+                If IOCount > 0 And mystreamBuff(0) <> 10 And mystreamBuff(0) <> 13 Then
                     strLine = strLine & Chr(mystreamBuff(0))
                 End If
             Loop Until mystreamBuff(0) = 13 Or IOCount < 1
@@ -225,6 +225,8 @@ HdlErr:
             ErrHnd(strErr)
             return false
 
+        Finally
+            If Not mystreamReader Is Nothing Then mystreamReader.Close()
         End Try
 
     End Function

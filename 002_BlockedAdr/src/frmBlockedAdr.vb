@@ -43,10 +43,10 @@ Public Class frmBlockedAdr
             Point1.Y = Me.Top
             Rectangle1 = Screen.GetWorkingArea(Point1)
             Rectangle2 = Screen.GetBounds(Point1)
-            ' Uses the working area's Width and Height, not Right and Bottom; the form starts with
-            ' only its top 10 pixels inside the area.
-            Me.Left = Rectangle1.Width - Me.Width - 10 ' places form on far right  
-            Me.Top = Rectangle1.Height - 10
+            ' The form starts at the working area's bottom right corner, with only its top 10
+            ' pixels inside the area.
+            Me.Left = Rectangle1.Right - Me.Width - 10 ' places form on far right  
+            Me.Top = Rectangle1.Bottom - 10
             Me.TimerBlkAdr.Enabled = True
         Catch ex As Exception
 

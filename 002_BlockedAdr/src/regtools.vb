@@ -71,9 +71,9 @@ CreateKeyErr:
         If RegDeleteKey(hSubKey, Key) = ERROR_SUCCESS Then
             DeleteKey = True
         Else
-            RegCloseKey(hSubKey)
             DeleteKey = False
         End If
+        RegCloseKey(hSubKey)
 
 DeleteKeyExit:
         Exit Function
@@ -236,8 +236,8 @@ GetKeysError:
                 ReDim Preserve SubKeysList(2, UBound(SubKeysList, 2) + 1)
                 SubKeysList(1, UBound(SubKeysList, 2)) = Left$(cKeyClass, dKeyClass)
                 ' The reported length counts the terminating NUL, so "abc" reports 4 and keeps 3
-                ' characters.
-                SubKeysList(2, UBound(SubKeysList, 2)) = Left$(cValue, dValue - 1)
+                ' characters; an empty value stored without it reports 0 and keeps none.
+                SubKeysList(2, UBound(SubKeysList, 2)) = Left$(cValue, Math.Max(dValue - 1, 0))
             End If
             i = i + 1
         Loop
@@ -294,8 +294,8 @@ DeleteSubKeyErr:
         RegCreateKeyEx(mhKey, mRegistryPath, 0, "", _
         REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate)
 
-        ' Stored as a string value; the path is created if absent.
-        RetVal = RegSetValueEx(hSubKey, Subkey, 0, REG_SZ, CStr(DefaultValue), Len(DefaultValue))
+        ' Stored as a string value with its terminating NUL; the path is created if absent.
+        RetVal = RegSetValueEx(hSubKey, Subkey, 0, REG_SZ, CStr(DefaultValue), Len(DefaultValue) + 1)
 
         RegCloseKey(hSubKey)
         CreateSubKey = (RetVal = ERROR_SUCCESS)
@@ -364,7 +364,8 @@ LocalError:
         RegCreateKeyEx(mhKey, mRegistryPath, 0, "", _
                REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate)
 
-        RetVal = RegSetValueEx(hSubKey, Subkey, 0, REG_SZ, CStr(NewValue), Len(NewValue))
+        ' The size counts the terminating NUL, which GetValueData drops.
+        RetVal = RegSetValueEx(hSubKey, Subkey, 0, REG_SZ, CStr(NewValue), Len(NewValue) + 1)
         RegCloseKey(hSubKey)
         SetValueData = (RetVal = ERROR_SUCCESS)
 
@@ -458,9 +459,10 @@ LocalError:
 
         For i = 0 To 24 Step 8
             ' Reads the first four characters least significant first, the inverse of LongToStr:
-            ' Chr(4) & Chr(3) & Chr(2) & Chr(1) gives &H01020304. cLongStr is ByRef and loses
+            ' Chr(4) & Chr(3) & Chr(2) & Chr(1) gives &H01020304. The fourth, most significant
+            ' byte carries the sign, so Chr(255) there counts as -1. cLongStr is ByRef and loses
             ' those characters.
-            StrToLong = StrToLong + Asc(cLongStr) * (2 ^ cPower)
+            StrToLong = StrToLong + (Asc(cLongStr) - IIf(i = 24 And Asc(cLongStr) > 127, 256, 0)) * (2 ^ cPower)
             cLongStr = Microsoft.VisualBasic.Right(cLongStr, Len(cLongStr) - 1)
             cPower = cPower + 8 'advance 1 byte
         Next i

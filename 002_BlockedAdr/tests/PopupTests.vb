@@ -28,11 +28,13 @@ Public Class PopupTests
             MinutesAgo(3) & ">ads.example.net" & vbCrLf &
             "2025-12-15 10:04:00>old.example.com" & vbCrLf &
             "no address here" & vbCrLf &
-            MinutesAgo(1) & ">track.example.org" & vbCrLf)
+            MinutesAgo(1) & ">track.example.org")
         Popup.ListBox1.Items.Clear()
 
         Assert.True(CheckMessages())
         Assert.Equal({"ads.example.net", "track.example.org"}, Popup.ListBox1.Items.Cast(Of String)())
+        ' The file is closed again.
+        IO.File.Open(IO.Path.Combine(WELLAVIO_TEMP_PATH, "Blocked.txt"), IO.FileMode.Open, IO.FileAccess.Write, IO.FileShare.None).Close()
     End Sub
 
     <Fact>

@@ -35,6 +35,8 @@ Public Class RegistryTests
     Public Sub AStringSettingIsSavedReadAndDeleted()
         Assert.True(VxdSaveSetting("Software\", TestKey, "Proxy", "proxy.example.net"))
         Assert.Equal("proxy.example.net", VxdGetSetting("Software\", TestKey, "Proxy"))
+        Assert.True(mRegTool.CreateSubKey("Port", "8080"))
+        Assert.Equal("8080", mRegTool.GetValueData("Port", ""))
 
         VxdDeleteSetting("Software\", TestKey, "Proxy")
         Assert.Equal("", VxdGetSetting("Software\", TestKey, "Proxy"))
