@@ -83,7 +83,8 @@ Module Win32Api
     End Function
 
     ' Type 4 takes the four characters that LongToStr makes and stores the DWORD; any other type
-    ' stores the first cbData characters of the string and the NUL that ends it, as Windows does.
+    ' stores the first cbData characters of the NUL-ended string, as Windows does, so the NUL is
+    ' kept only when cbData counts it.
     Public Function RegSetValueEx(ByVal hKey As Integer, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, ByVal lpData As String, ByVal cbData As Integer) As Integer
         Dim Key As Microsoft.Win32.RegistryKey = KeyOf(hKey)
         Dim i As Integer
