@@ -13,9 +13,7 @@ namespace PCProxyLib
                         Init();
                     }
                     _ICLSPNotifierEvents_SinkHelper helper = new _ICLSPNotifierEvents_SinkHelper();
-                    int cookie = 0;
-                    m_ConnectionPoint.Advise(helper, out cookie);
-                    helper.m_dwCookie = cookie;
+                    m_ConnectionPoint.Advise(helper, out helper.m_dwCookie);
                     helper.m_NotifyDelegate = value;
                     m_aEventSinkHelpers.Add(helper);
                 }

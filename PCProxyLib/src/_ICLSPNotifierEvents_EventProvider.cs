@@ -8,12 +8,10 @@ namespace PCProxyLib
 
         private void Init()
         {
-            System.Runtime.InteropServices.ComTypes.IConnectionPoint tmp = null;
             // The bytes follow the Guid(byte[]) layout, with the first three fields little-endian,
             // and must match the event interface's identifier.
             System.Guid g = new System.Guid(new byte[] { 0xa4, 0xae, 0x14, 0x77, 0x3a, 0xe1, 0xa9, 0x48, 0xb9, 0xab, 0x85, 0x8f, 0xe5, 0xe8, 0x2f, 0x4a });
-            m_ConnectionPointContainer.FindConnectionPoint(ref g, out tmp);
-            m_ConnectionPoint = ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)(tmp));
+            m_ConnectionPointContainer.FindConnectionPoint(ref g, out m_ConnectionPoint);
             m_aEventSinkHelpers = new System.Collections.ArrayList();
         }
 
