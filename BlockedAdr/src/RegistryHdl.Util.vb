@@ -48,8 +48,6 @@ Err_:
 
 	'=================================================================================
     Public Function VxdSaveBinSetting(ByRef PATH As String, ByRef RegistryKey As String, ByRef RegistrySubKey As String, ByRef RegistryValue As Long, Optional ByVal MainKey As String = "") As Object
-        Dim bRegOk As Boolean
-
         On Error GoTo Err_
 
         If (PATH = "Software\" And RegistryKey = "cydeTo") Then mRegTool.hKey = Hkeys.HKEY_LOCAL_MACHINE
@@ -58,8 +56,7 @@ Err_:
             mRegTool.hKey = MainKey
         End If
         mRegTool.RegistryPath = PATH & RegistryKey
-        bRegOk = mRegTool.SetBinValueData(RegistrySubKey, RegistryValue)
-        VxdSaveBinSetting = bRegOk
+        VxdSaveBinSetting = mRegTool.SetBinValueData(RegistrySubKey, RegistryValue)
 
 Exit_:
         Exit Function
@@ -71,17 +68,12 @@ Err_:
 
 	'=================================================================================
     Public Function VxdSaveSetting(ByRef PATH As String, ByRef RegistryKey As String, ByRef RegistrySubKey As String, ByRef RegistryValue As String) As Boolean
-        Dim bRegOk As Boolean
-        Dim ErrStr As String
-
         Try
             If (PATH = "Software\" And RegistryKey = "cydeTo") Then mRegTool.hKey = Hkeys.HKEY_LOCAL_MACHINE
             mRegTool.RegistryPath = PATH & RegistryKey
-            bRegOk = mRegTool.SetValueData(RegistrySubKey, RegistryValue)
-            VxdSaveSetting = bRegOk
+            VxdSaveSetting = mRegTool.SetValueData(RegistrySubKey, RegistryValue)
         Catch ex As Exception
-            ErrStr = MODULE_ & "VxdSaveSetting " & ERR.Description
-            ErrHnd(ErrStr)
+            ErrHnd(MODULE_ & "VxdSaveSetting " & ERR.Description)
             VxdSaveSetting = False
         End Try
     End Function

@@ -165,8 +165,7 @@ HdlErr:
 
         Catch ex As Exception
 
-            Dim strErr AS string = "Utils--ReadOneLine - " & Err.Description
-            ErrHnd(strErr)
+            ErrHnd("Utils--ReadOneLine - " & Err.Description)
         End Try
 
     End Function
@@ -180,7 +179,6 @@ HdlErr:
         Dim strBuff As String = String.empty
         Dim nPos As Integer
         Dim curString As String = String.empty
-        Dim fs As IO.StreamWriter = Nothing
         Dim fRead As Boolean = False
 
         Try
@@ -221,8 +219,7 @@ HdlErr:
             return  nFound
         Catch ex As Exception
 
-            Dim strErr As string = "Utils-CheckMessages - " & Err.Description
-            ErrHnd(strErr)
+            ErrHnd("Utils-CheckMessages - " & Err.Description)
             return false
 
         Finally

@@ -37,12 +37,10 @@ Public Class frmBlockedAdr
             End If
 
             Dim Rectangle1 As Rectangle
-            Dim Rectangle2 As Rectangle
             Dim Point1 As Point
             Point1.X = Me.Left
             Point1.Y = Me.Top
             Rectangle1 = Screen.GetWorkingArea(Point1)
-            Rectangle2 = Screen.GetBounds(Point1)
             ' The form starts at the working area's bottom right corner, with only its top 10
             ' pixels inside the area.
             Me.Left = Rectangle1.Right - Me.Width - 10 ' places form on far right  

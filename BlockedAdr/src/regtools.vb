@@ -80,8 +80,7 @@ DeleteKeyExit:
 
 DeleteKeyErr:
         LastError = Err.Description
-        Dim strerr As string = "RegTools-DeleteKey: " & LastError
-        ErrHnd(strerr)
+        ErrHnd("RegTools-DeleteKey: " & LastError)
         Resume DeleteKeyExit
 
     End Function
@@ -137,8 +136,7 @@ GetKeysExit:
 
 GetKeysError:
         LastError = Err.Description
-        Dim strErr As string = "RegTools-GetAllKeys " & LastError
-        ErrHnd(strErr)
+        ErrHnd("RegTools-GetAllKeys " & LastError)
         Resume GetKeysExit
 
     End Sub
@@ -194,8 +192,7 @@ GetKeysExit:
 
 GetKeysError:
         LastError = Err.Description
-        Dim strErr As string = "RegTools-GetAllKeys: " & LastError
-        ErrHnd(strErr)
+        ErrHnd("RegTools-GetAllKeys: " & LastError)
         Resume GetKeysExit
 
     End Function
@@ -249,8 +246,7 @@ GetSubKeysExit:
 
 GetSubKeysError:
         LastError = Err.Description
-        Dim strErr As string = "RegTools-GetAllSubKeys: " & LastError
-        ErrHnd(strErr)
+        ErrHnd("RegTools-GetAllSubKeys: " & LastError)
         Resume GetSubKeysExit
 
     End Function
@@ -386,7 +382,6 @@ LocalError:
         Dim RetVal As Integer
         Dim hSubKey As Integer
         Dim SA As SECURITY_ATTRIBUTES
-        Dim cTmp As Object
 
 
         On Error GoTo LocalError
@@ -396,9 +391,7 @@ LocalError:
 
         ' LongToStr packs the Short into four characters, and the value is written with type 4 and
         ' length 4 to match.
-        cTmp = LongToStr(CInt(NewValue))
-
-        RetVal = RegSetValueEx(hSubKey, Subkey, 0, 4, CStr(cTmp), 4)
+        RetVal = RegSetValueEx(hSubKey, Subkey, 0, 4, LongToStr(CInt(NewValue)), 4)
         RegCloseKey(hSubKey)
         SetBinValueData = (RetVal = ERROR_SUCCESS)
 
