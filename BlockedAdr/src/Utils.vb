@@ -16,7 +16,7 @@ Module Utils
         Try
 
             ' ErrHnd and CheckMessages build their file paths from this folder.
-            WELLAVIO_TEMP_PATH = GetSpecialFolderByCLSID(&H23&) & "\eWellavio"
+            WELLAVIO_TEMP_PATH = GetSpecialFolderByCSIDL(&H23&) & "\eWellavio"
             TheRegLanguage = VxdGetSetting("Software\", "eWellavio", "Language")
             ' An empty setting leaves TheLanguage unchanged; any value other than HE, EN or FR
             ' becomes HE.
@@ -38,7 +38,7 @@ Module Utils
     End Function
 
 
-    Public Function GetSpecialFolderByCLSID(ByVal lngCSIDL As Long) As String
+    Public Function GetSpecialFolderByCSIDL(ByVal lngCSIDL As Long) As String
 
         Dim offset As Integer
         Dim i As Integer
@@ -66,11 +66,11 @@ Module Utils
 
         Catch ex As Exception
             strRetVal = ""
-            ErrHnd("Utils-GetSpecialFolderByCLSID - " & Err.Description)
+            ErrHnd("Utils-GetSpecialFolderByCSIDL - " & Err.Description)
         End Try
 
 
-        GetSpecialFolderByCLSID = strRetVal
+        GetSpecialFolderByCSIDL = strRetVal
 
     End Function
 

@@ -91,14 +91,14 @@ DeleteKeyErr:
 
         Dim i As Integer
         Dim RetVal As Integer
-        Dim cClass As String
-        Dim dClass As Integer
+        Dim cName As String
+        Dim dName As Integer
         Dim hSubKey As Integer
         Dim cBuffer As String
         Dim dBuffer As Integer
         Dim lReserved As Integer
         Dim SA As SECURITY_ATTRIBUTES
-        Dim http_keys As FILETIME
+        Dim LastWriteTime As FILETIME
 
         On Error GoTo GetKeysError
         i = 0
@@ -110,19 +110,19 @@ DeleteKeyErr:
         RetVal = RegCreateKeyEx(mhKey, mRegistryPath, 0, "", REG_OPTION_NON_VOLATILE, &H3F, SA, hSubKey, mCreate)
         Do While RetVal = ERROR_SUCCESS
 
-            cClass = Space$(255)
-            dClass = Len(cClass)
+            cName = Space$(255)
+            dName = Len(cName)
 
             ' Both lengths are reset before every call because the call replaces them with the
             ' count written.
             cBuffer = Space$(255)
             dBuffer = Len(cBuffer)
-            RetVal = RegEnumKeyEx(hSubKey, i, cClass, dClass, lReserved, cBuffer, dBuffer, http_keys)
+            RetVal = RegEnumKeyEx(hSubKey, i, cName, dName, lReserved, cBuffer, dBuffer, LastWriteTime)
 
 
             If RetVal = 0 Then
                 ReDim Preserve KeysList(UBound(KeysList) + 1)
-                KeysList(UBound(KeysList)) = Left$(cClass, dClass) & " " & Left$(cBuffer, dBuffer)
+                KeysList(UBound(KeysList)) = Left$(cName, dName) & " " & Left$(cBuffer, dBuffer)
                 Debug.Print(KeysList(UBound(KeysList)))
             End If
 
@@ -146,12 +146,12 @@ GetKeysError:
 
         Dim i As Integer
         Dim RetVal As Integer
-        Dim cClass As String
-        Dim dClass As Integer
+        Dim cName As String
+        Dim dName As Integer
         Dim cBuffer As String
         Dim dBuffer As Integer
         Dim hSubKey As Integer
-        Dim http_keys As FILETIME
+        Dim LastWriteTime As FILETIME
         Dim sPath As String
         Dim sName As String
 
@@ -163,22 +163,22 @@ GetKeysError:
         RetVal = RegOpenKeyEx(mhKey, mRegistryPath, 0, &H3F, hSubKey)
         Do While RetVal = ERROR_SUCCESS
 
-            cClass = New String(Chr(0), 2000)
-            dClass = Len(cClass)
+            cName = New String(Chr(0), 2000)
+            dName = Len(cName)
             cBuffer = New String(Chr(0), 2000)
             dBuffer = Len(cBuffer)
-            RetVal = RegEnumKeyEx(hSubKey, i, cClass, dClass, 0, cBuffer, dBuffer, http_keys)
+            RetVal = RegEnumKeyEx(hSubKey, i, cName, dName, 0, cBuffer, dBuffer, LastWriteTime)
 
             If RetVal = 0 Then
 
                 ' Reads DisplayName from the subkey just enumerated and stops at the first match.
                 sPath = mRegistryPath
-                mRegistryPath = sPath & "\" & Left$(cClass, dClass)
+                mRegistryPath = sPath & "\" & Left$(cName, dName)
                 sName = GetValueData("DisplayName", "")
                 mRegistryPath = sPath
                 If StrComp(sName, Subkey, CompareMethod.Text) = 0 Then
 
-                    GetAKey = Left$(cClass, dClass) & " " & Left$(cBuffer, dBuffer)
+                    GetAKey = Left$(cName, dName) & " " & Left$(cBuffer, dBuffer)
                     Exit Do
                 End If
                 i = i + 1
@@ -202,8 +202,8 @@ GetKeysError:
 
         Dim i As Integer
         Dim RetVal As Integer
-        Dim cKeyClass As String
-        Dim dKeyClass As Integer
+        Dim cValueName As String
+        Dim dValueName As Integer
         Dim dValue As Integer
         Dim cValue As String
         Dim hSubKey As Integer
@@ -224,14 +224,14 @@ GetKeysError:
         Do While RetVal = ERROR_SUCCESS
             ' Returns True once the key opens, even when it holds no values.
             GetAllSubKeys = True
-            cKeyClass = New String(Chr(0), 1024)
-            dKeyClass = Len(cKeyClass)
+            cValueName = New String(Chr(0), 1024)
+            dValueName = Len(cValueName)
             cValue = New String(Chr(0), 1024)
             dValue = Len(cValue)
-            RetVal = RegEnumValue(hSubKey, i, cKeyClass, dKeyClass, dReserved, lType, cValue, dValue)
+            RetVal = RegEnumValue(hSubKey, i, cValueName, dValueName, dReserved, lType, cValue, dValue)
             If RetVal = 0 Then
                 ReDim Preserve SubKeysList(2, UBound(SubKeysList, 2) + 1)
-                SubKeysList(1, UBound(SubKeysList, 2)) = Left$(cKeyClass, dKeyClass)
+                SubKeysList(1, UBound(SubKeysList, 2)) = Left$(cValueName, dValueName)
                 ' The reported length counts the terminating NUL, so "abc" reports 4 and keeps 3
                 ' characters; an empty value stored without it reports 0 and keeps none.
                 SubKeysList(2, UBound(SubKeysList, 2)) = Left$(cValue, Math.Max(dValue - 1, 0))
