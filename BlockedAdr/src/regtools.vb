@@ -120,7 +120,7 @@ DeleteKeyErr:
             RetVal = RegEnumKeyEx(hSubKey, i, cName, dName, lReserved, cBuffer, dBuffer, LastWriteTime)
 
 
-            If RetVal = 0 Then
+            If RetVal = ERROR_SUCCESS Then
                 ReDim Preserve KeysList(UBound(KeysList) + 1)
                 KeysList(UBound(KeysList)) = Left$(cName, dName) & " " & Left$(cBuffer, dBuffer)
                 Debug.Print(KeysList(UBound(KeysList)))
@@ -169,7 +169,7 @@ GetKeysError:
             dBuffer = Len(cBuffer)
             RetVal = RegEnumKeyEx(hSubKey, i, cName, dName, 0, cBuffer, dBuffer, LastWriteTime)
 
-            If RetVal = 0 Then
+            If RetVal = ERROR_SUCCESS Then
 
                 ' Reads DisplayName from the subkey just enumerated and stops at the first match.
                 sPath = mRegistryPath
@@ -229,7 +229,7 @@ GetKeysError:
             cValue = New String(Chr(0), 1024)
             dValue = Len(cValue)
             RetVal = RegEnumValue(hSubKey, i, cValueName, dValueName, dReserved, lType, cValue, dValue)
-            If RetVal = 0 Then
+            If RetVal = ERROR_SUCCESS Then
                 ReDim Preserve SubKeysList(2, UBound(SubKeysList, 2) + 1)
                 SubKeysList(1, UBound(SubKeysList, 2)) = Left$(cValueName, dValueName)
                 ' The reported length counts the terminating NUL, so "abc" reports 4 and keeps 3
